@@ -20,7 +20,7 @@ Public Class ProgramTests
         For Each f In Directory.GetFiles(program)
             File.Copy(f, Path.Combine(dir, Path.GetFileName(f)))
         Next
-        WriteIni("Settinglo.ini", "X=100", "Y=80", "Xsize=526", "Ysize=448", "Judge=7")
+        WriteIni("Settinglo.ini", "X=" & Saved.X, "Y=" & Saved.Y, "Xsize=526", "Ysize=448", "Judge=7")
         WriteIni("Setting.ini", "Start=40", "OD=255", "Target=200", "ODL=30", "Color=0", "Time=500")
     End Sub
 
@@ -92,8 +92,11 @@ Public Class ProgramTests
         Return Tuple.Create(New Rectangle(n(4), n(5), n(0), n(1)), New Point(n(4) - n(2), n(5) - n(3)))
     End Function
 
-    Shared Function WaitForWindow(Optional frame As Point? = Nothing) As Rectangle
-        Return WaitFor(Function() Place("Pattern"), Function(w) w IsNot Nothing AndAlso (frame Is Nothing OrElse w.Item2 = frame.Value), "the Pattern window at " & frame.ToString()).Item1
+    ' The place in the Settinglo.ini that each test starts with.
+    Shared ReadOnly Saved As New Point(100, 80)
+
+    Shared Function WaitForWindow(frame As Point) As Rectangle
+        Return WaitFor(Function() Place("Pattern"), Function(w) w IsNot Nothing AndAlso w.Item2 = frame, "the Pattern window at " & frame.ToString()).Item1
     End Function
 
     Shared Function Pixel(at As Point) As Color
@@ -124,7 +127,7 @@ Public Class ProgramTests
     <Fact>
     Public Sub PatternShowsStartThenTargetInGreyOverAndOver()
         Start()
-        Dim at = Inside(WaitForWindow())
+        Dim at = Inside(WaitForWindow(Saved))
         For Each level In {40, 200, 40, 200}
             WaitForColour(at, level, level, level)
         Next
@@ -133,7 +136,7 @@ Public Class ProgramTests
     <Fact>
     Public Sub ChangedSettingIsTakenUpWithoutRestart()
         Start()
-        Dim at = Inside(WaitForWindow())
+        Dim at = Inside(WaitForWindow(Saved))
         WaitForColour(at, 40, 40, 40)
         Reload("Start=90", "OD=255", "Target=150", "ODL=30", "Color=0", "Time=500")
         WaitForColour(at, 90, 90, 90)
@@ -143,7 +146,7 @@ Public Class ProgramTests
     <Fact>
     Public Sub RecordSavesThePlaceAndRestartsThere()
         Dim first = Start()
-        WaitForWindow(New Point(100, 80))
+        WaitForWindow(Saved)
         Run("wmctrl", "-r Pattern -e 0,250,160,-1,-1")
         WaitForWindow(New Point(250, 160))
         Dim button = WaitFor(Function() Place("記錄"), Function(b) b IsNot Nothing, "the 記錄 button").Item1
@@ -157,7 +160,7 @@ Public Class ProgramTests
     <Fact>
     Public Sub ClosingTheWindowEndsTheProcess()
         Dim program = Start()
-        WaitForWindow()
+        WaitForWindow(Saved)
         Run("wmctrl", "-c Pattern")
         Assert.True(program.WaitForExit(60000), "the process ends")
     End Sub
@@ -166,7 +169,7 @@ Public Class ProgramTests
     Public Sub ColourPicksTheChannelsAndAnyOtherKeepsThePreviousLevels()
         WriteIni("Setting.ini", "Start=40", "OD=255", "Target=200", "ODL=30", "Color=7", "Time=300")
         Start()
-        Dim at = Inside(WaitForWindow())
+        Dim at = Inside(WaitForWindow(Saved))
         WaitForColour(at, 0, 0, 0)
         Reload("Start=40", "OD=255", "Target=200", "ODL=30", "Color=1", "Time=300")
         WaitForColour(at, 40, 0, 0)
