@@ -170,6 +170,7 @@ Public Class ProgramTests
         WriteIni("Setting.ini", "Start=40", "OD=255", "Target=200", "ODL=30", "Color=7", "Time=300")
         Start()
         Dim at = Inside(WaitForWindow(Saved))
+        ' The test command's X server has a white root, so black is the program's own first drawing.
         WaitForColour(at, 0, 0, 0)
         Reload("Start=40", "OD=255", "Target=200", "ODL=30", "Color=1", "Time=300")
         WaitForColour(at, 40, 0, 0)

@@ -88,10 +88,11 @@ int GetPrivateProfileStringA(const char *section, const char *key, const char *d
     char buf[4096];
     const char *v = def ? def : "";
     int n, i, head, last, at;
-    char **lines = read_lines(file, &n);
+    char **lines;
+    if (size <= 0) return 0;
+    lines = read_lines(file, &n);
     at = find(lines, n, section, key, &head, &last);
     if (at >= 0) v = value_of(strcpy(buf, lines[at]), key);
-    if (size <= 0) return 0;
     snprintf(out, size, "%s", v);
     for (i = 0; i < n; i++) free(lines[i]);
     free(lines);
