@@ -259,7 +259,7 @@ Public Class form1
     End Sub
 
     Sub creat_vertxbuffer()
-        Dim ar(6) As CustomVertex.TransformedColored
+        Dim ar(5) As CustomVertex.TransformedColored
         ' Transformed vertices are given in window pixels with rhw 1, so no matrices are needed.
         ' Vertices 0-2 and 3-5 form two triangles covering (0,0) to (Width,Height). Each level
         ' must be 0-255 or Color.FromArgb throws.
@@ -273,7 +273,7 @@ Public Class form1
         buffer.SetData(ar, 0, 0)
     End Sub
     Sub creat_vertxbufferO()
-        Dim ar(6) As CustomVertex.TransformedColored
+        Dim ar(5) As CustomVertex.TransformedColored
         ar(0) = New CustomVertex.TransformedColored(0, 0, 0, 1, Color.FromArgb(OD1, OD2, OD3).ToArgb)
         ar(1) = New CustomVertex.TransformedColored(Width, 0, 0, 1, Color.FromArgb(OD1, OD2, OD3).ToArgb)
         ar(2) = New CustomVertex.TransformedColored(0, Height, 0, 1, Color.FromArgb(OD1, OD2, OD3).ToArgb)
@@ -283,7 +283,7 @@ Public Class form1
         buffer.SetData(ar, 0, 0)
     End Sub
     Sub creat_vertxbufferT()
-        Dim ar(6) As CustomVertex.TransformedColored
+        Dim ar(5) As CustomVertex.TransformedColored
         ar(0) = New CustomVertex.TransformedColored(0, 0, 0, 1, Color.FromArgb(Target1, Target2, Target3).ToArgb)
         ar(1) = New CustomVertex.TransformedColored(Width, 0, 0, 1, Color.FromArgb(Target1, Target2, Target3).ToArgb)
         ar(2) = New CustomVertex.TransformedColored(0, Height, 0, 1, Color.FromArgb(Target1, Target2, Target3).ToArgb)
@@ -293,7 +293,7 @@ Public Class form1
         buffer.SetData(ar, 0, 0)
     End Sub
     Sub creat_vertxbufferOL()
-        Dim ar(6) As CustomVertex.TransformedColored
+        Dim ar(5) As CustomVertex.TransformedColored
         ar(0) = New CustomVertex.TransformedColored(0, 0, 0, 1, Color.FromArgb(ODL1, ODL2, ODL3).ToArgb)
         ar(1) = New CustomVertex.TransformedColored(Width, 0, 0, 1, Color.FromArgb(ODL1, ODL2, ODL3).ToArgb)
         ar(2) = New CustomVertex.TransformedColored(0, Height, 0, 1, Color.FromArgb(ODL1, ODL2, ODL3).ToArgb)

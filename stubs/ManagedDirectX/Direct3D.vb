@@ -93,7 +93,7 @@ Namespace Microsoft.DirectX.Direct3D
             Vertices = Array.CreateInstance(vertexType, numVerts)
         End Sub
         Public Sub SetData(data As Array, lockAtOffset As Integer, flags As LockFlags)
-            Array.Copy(data, 0, Vertices, lockAtOffset, Math.Min(data.Length, Vertices.Length - lockAtOffset))
+            Array.Copy(data, 0, Vertices, lockAtOffset, data.Length)
         End Sub
     End Class
 
