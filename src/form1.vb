@@ -78,15 +78,13 @@ Public Class form1
 
     End Sub
     ''' <summary>
-    ''' It stores part of the last write time of Setting.ini in shortstring as a change marker.
+    ''' It stores the last write time of Setting.ini, in ticks, in shortstring as a change marker.
     ''' </summary>
     Private Sub filetime()
         Dim asd As String
         sInputInifile = sPath & "\" & "Setting.ini"
-        asd = System.IO.File.GetLastWriteTime(sInputInifile)
-        ' Only the text from the 19th character of the culture-formatted timestamp is kept. The
-        ' loop compares this substring, not the full time, to detect a change.
-        shortstring = Mid(asd, 19, 20)
+        asd = System.IO.File.GetLastWriteTime(sInputInifile).Ticks
+        shortstring = asd
     End Sub
     Private Sub directx_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         getlocation()

@@ -41,10 +41,10 @@ Public Class ProgramTests
         File.WriteAllText(Path.Combine(dir, name), "[Condition]" & vbLf & String.Join(vbLf, lines) & vbLf)
     End Sub
 
-    ' A new Setting.ini whose write time is a second on from the last, so the program sees a change.
-    Sub Reload(ParamArray lines As String())
+    ' A new Setting.ini whose write time is the given seconds on from the last, so the program sees a change.
+    Sub Reload(later As Integer, ParamArray lines As String())
         Dim setting = Path.Combine(dir, "Setting.ini")
-        Dim written = File.GetLastWriteTime(setting).AddSeconds(1)
+        Dim written = File.GetLastWriteTime(setting).AddSeconds(later)
         WriteIni("Setting.ini", lines)
         File.SetLastWriteTime(setting, written)
     End Sub
@@ -54,7 +54,6 @@ Public Class ProgramTests
         info.EnvironmentVariables("MONO_IOMAP") = "all"
         info.EnvironmentVariables("MONO_PATH") = dir
         info.EnvironmentVariables("LD_LIBRARY_PATH") = dir
-        info.EnvironmentVariables("LC_ALL") = "C"
         Return Process.Start(info)
     End Function
 
@@ -138,9 +137,12 @@ Public Class ProgramTests
         Start()
         Dim at = Inside(WaitForWindow(Saved))
         WaitForColour(at, 40, 40, 40)
-        Reload("Start=90", "OD=255", "Target=150", "ODL=30", "Color=0", "Time=500")
+        Reload(1, "Start=90", "OD=255", "Target=150", "ODL=30", "Color=0", "Time=500")
         WaitForColour(at, 90, 90, 90)
         WaitForColour(at, 150, 150, 150)
+        ' A save ten seconds on is a change too, though its time ends in the same digit.
+        Reload(10, "Start=60", "OD=255", "Target=150", "ODL=30", "Color=0", "Time=500")
+        WaitForColour(at, 60, 60, 60)
     End Sub
 
     <Fact>
@@ -172,14 +174,14 @@ Public Class ProgramTests
         Dim at = Inside(WaitForWindow(Saved))
         ' The test command's X server has a white root, so black is the program's own first drawing.
         WaitForColour(at, 0, 0, 0)
-        Reload("Start=40", "OD=255", "Target=200", "ODL=30", "Color=1", "Time=300")
+        Reload(1, "Start=40", "OD=255", "Target=200", "ODL=30", "Color=1", "Time=300")
         WaitForColour(at, 40, 0, 0)
-        Reload("Start=40", "OD=255", "Target=200", "ODL=30", "Color=2", "Time=300")
+        Reload(1, "Start=40", "OD=255", "Target=200", "ODL=30", "Color=2", "Time=300")
         WaitForColour(at, 0, 40, 0)
-        Reload("Start=40", "OD=255", "Target=200", "ODL=30", "Color=3", "Time=300")
+        Reload(1, "Start=40", "OD=255", "Target=200", "ODL=30", "Color=3", "Time=300")
         WaitForColour(at, 0, 0, 40)
         ' Time is still read, so a Start level held for 2 s shows that this load was taken up.
-        Reload("Start=90", "OD=255", "Target=150", "ODL=30", "Color=9", "Time=3000")
+        Reload(1, "Start=90", "OD=255", "Target=150", "ODL=30", "Color=9", "Time=3000")
         Dim held = Stopwatch.StartNew()
         WaitFor(Function() Pixel(at), Function(c)
                                           If c <> Color.FromArgb(0, 0, 40) Then held.Restart()
