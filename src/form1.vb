@@ -132,6 +132,7 @@ Public Class form1
     ''' responsive.
     ''' </summary>
     Private Sub form_load() Handles Me.Shown
+reload:
         Dim mode = Manager.Adapters.Default.CurrentDisplayMode()
         Dim refresh As String = String.Format("{0}" + vbLf, mode.RefreshRate)
         getparameter()
@@ -213,9 +214,8 @@ Public Class form1
             If shortstring <> tempstring Then
                 System.Threading.Thread.Sleep(100)
                 getparameter()
-                ' This calls the handler again from inside its own loop. The new call re-reads the
-                ' levels and runs its own loop, and the outer loop is never resumed.
-                form_load()
+                ' The handler starts again from its top, which re-reads the levels.
+                GoTo reload
             End If
             ' Start is shown for Time ms. OD is presented and at once replaced by Target, which is
             ' shown for Time ms. ODL is then presented and at once replaced by the next Start. So
