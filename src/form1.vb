@@ -94,7 +94,7 @@ Public Class form1
         Me.Size = New System.Drawing.Size(Xsi, Ysi)
         ' It is called after the size is applied so the back buffer uses the saved width and
         ' height.
-        initilizdx()
+        initializedx()
     End Sub
     Dim device As Device
     Dim buffer As VertexBuffer
@@ -131,7 +131,7 @@ Public Class form1
     ''' This runs on Shown and never returns, and DoEvents inside the loop keeps the window
     ''' responsive.
     ''' </summary>
-    Private Sub form_load() Handles Me.Shown
+    Private Sub form1_Shown() Handles Me.Shown
 reload:
         Dim mode = Manager.Adapters.Default.CurrentDisplayMode()
         Dim refresh As String = String.Format("{0}" + vbLf, mode.RefreshRate)
@@ -234,7 +234,7 @@ reload:
             GC.WaitForPendingFinalizers()
         End While
     End Sub
-    Sub initilizdx()
+    Sub initializedx()
 
         Dim devpara As New PresentParameters
 
@@ -340,8 +340,8 @@ reload:
     ''' <summary>
     ''' This ends the whole process, including the drawing loop inside the Shown handler.
     ''' </summary>
-    Private Sub test(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Closed
-        Environment.Exit((Environment.ExitCode))
+    Private Sub form1_Closed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Closed
+        Environment.Exit(Environment.ExitCode)
         System.Windows.Forms.Application.Exit()
 
     End Sub
