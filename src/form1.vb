@@ -78,13 +78,11 @@ Public Class form1
 
     End Sub
     ''' <summary>
-    ''' It stores the last write time of Setting.ini, in ticks, in shortstring as a change marker.
+    ''' It stores the last write time of Setting.ini, in ticks, in writetime as a change marker.
     ''' </summary>
     Private Sub filetime()
-        Dim asd As String
         sInputInifile = sPath & "\" & "Setting.ini"
-        asd = System.IO.File.GetLastWriteTime(sInputInifile).Ticks
-        shortstring = asd
+        writetime = System.IO.File.GetLastWriteTime(sInputInifile).Ticks
     End Sub
     Private Sub directx_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         getlocation()
@@ -101,7 +99,7 @@ Public Class form1
     Dim testout As Boolean
     Dim judge As Integer
     Dim Colorjudge As Integer
-    Dim shortstring As String
+    Dim writetime As Long
     Dim Xlo As Integer
     Dim Ylo As Integer
     Dim Xsi As Integer
@@ -137,8 +135,8 @@ reload:
         Dim refresh As String = String.Format("{0}" + vbLf, mode.RefreshRate)
         getparameter()
         filetime()
-        Dim tempstring As String
-        tempstring = shortstring
+        Dim loadedwritetime As Long
+        loadedwritetime = writetime
         Dim StarS As Integer
         Dim ToD As Integer
         Dim ToT As Integer
@@ -211,7 +209,7 @@ reload:
 
             System.Windows.Forms.Application.DoEvents()
             filetime()
-            If shortstring <> tempstring Then
+            If writetime <> loadedwritetime Then
                 System.Threading.Thread.Sleep(100)
                 getparameter()
                 ' The handler starts again from its top, which re-reads the levels.
