@@ -131,8 +131,6 @@ Public Class form1
     ''' </summary>
     Private Sub form1_Shown() Handles Me.Shown
 reload:
-        Dim mode = Manager.Adapters.Default.CurrentDisplayMode()
-        Dim refresh As String = String.Format("{0}" + vbLf, mode.RefreshRate)
         getparameter()
         filetime()
         Dim loadedwritetime As Long
@@ -141,8 +139,6 @@ reload:
         Dim ToD As Integer
         Dim ToT As Integer
         Dim ToL As Integer
-        Dim ll As Integer
-        ll = (Time) / (1000 / refresh)
         ' These are implicit Integer conversions, so an empty or non-numeric box throws
         ' InvalidCastException.
         StarS = txtS.Text
@@ -205,7 +201,7 @@ reload:
             ODL2 = 0
             ODL3 = ToL
         End If
-        While (1)
+        While True
 
             System.Windows.Forms.Application.DoEvents()
             filetime()

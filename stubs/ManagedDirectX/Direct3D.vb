@@ -42,7 +42,6 @@ Namespace Microsoft.DirectX.Direct3D
     End Enum
 
     Public Class DisplayMode
-        Public ReadOnly Property RefreshRate As Integer = 60
         Public ReadOnly Property Format As Format = Format.X8R8G8B8
     End Class
 
@@ -51,10 +50,9 @@ Namespace Microsoft.DirectX.Direct3D
     End Class
 
     Public Class AdapterListCollection
-        Public ReadOnly Property [Default] As New AdapterInformation
         Default Public ReadOnly Property Item(index As Integer) As AdapterInformation
             Get
-                Return [Default]
+                Return New AdapterInformation
             End Get
         End Property
     End Class
