@@ -311,17 +311,7 @@ reload:
     ''' created at the new size.
     ''' </summary>
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
-        Dim tempol As Integer
-        Dim tempot As Integer
-        Dim temposi As Size
-        Dim temposix As Integer
-        Dim temposiy As Integer
-        tempol = Me.Location.X
-        tempot = Me.Location.Y
-        temposi = Me.Size
-        temposix = temposi.Width
-        temposiy = temposi.Height
-        savelocation(tempol, tempot, temposix, temposiy)
+        savelocation(Me.Location.X, Me.Location.Y, Me.Size.Width, Me.Size.Height)
         Restart()
     End Sub
     Private Sub Restart()
